@@ -165,15 +165,12 @@ Public Class Velrelio
         ' CallingFunction value, so the step codes below show where a print failed.
         CreatePrint = "1"
         CallingFunction = "1"
-        con = Fennoren.Web.Help.Helper.GetConnection()
-
-        ' This is outside the Try, so a failure to connect reaches the caller as an exception, not
-        ' as an error string.
-        If con.State <> ConnectionState.Open Then
-            con.Open()
-        End If
-
         Try
+            con = Fennoren.Web.Help.Helper.GetConnection()
+
+            If con.State <> ConnectionState.Open Then
+                con.Open()
+            End If
 
             CallingFunction = "3"
             Dim GenericStore As New Data4Sql.Store("StoreCode=" & TOFromStoreCode, con)
@@ -184,6 +181,7 @@ Public Class Velrelio
 
             TransferOutCopy4PrintFieldsTable = New Hashtable
             TransferOutCopy4PrintFieldsTable.Add("fDate", TODate)
+            TransferOutCopy4PrintFieldsTable.Add("gDate", TODate)
             TransferOutCopy4PrintFieldsTable.Add("gNumber", TONumber)
             TransferOutCopy4PrintFieldsTable.Add("SCode", TOToStoreCode)
             TransferOutCopy4PrintFieldsTable.Add("FSCode", TOFromStoreCode)
