@@ -372,11 +372,11 @@ Public Class Velrelio
                                 Position = Position + 28
                             ElseIf Index = wordlength Then
                                 ' When the length is an exact multiple of 28 (e.g. 56), the last
-                                ' piece is a full 28 characters and takes the quantity and MRP
-                                ' directly.
+                                ' piece is a full 28 characters; it is padded back to 28 after
+                                ' LTrim and takes the quantity and MRP.
                                 If SpliName.Length Mod 28 = 0 Then
                                     StrLine = ""
-                                    StrLine = LTrim(SpliName.Substring(Position, stringlength))
+                                    StrLine = LTrim(SpliName.Substring(Position, stringlength)).PadRight(28)
                                     StrLine = StrLine & XmlNodeDetail1.Attributes("Quantity").Value.ToString.PadLeft(3)
                                     StrLine = StrLine & XmlNodeDetail1.Attributes("MRPTotal").Value.ToString.PadLeft(9)
                                     StrWriterTransferoutCopy.WriteLine(StrLine)
