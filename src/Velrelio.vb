@@ -140,8 +140,8 @@ Public Class Velrelio
         Dim XmlNodeDetail As XmlNodeList
         Dim XmlNodeDetail1 As XmlNode
         Dim StrLine As String
-        Dim Position, Index, wordlength, stringlength As Integer
-        Dim SpliName As String
+        Dim Position, Index, piececount, stringlength As Integer
+        Dim ProductName As String
         Dim seperator As String
 
         Dim Precisionformat As String
@@ -355,28 +355,28 @@ Public Class Velrelio
             ' written.
             For Each XmlNodeDetail1 In XmlNodeDetail
                 Position = 0
-                SpliName = XmlNodeDetail1.Attributes("ProductName").Value
+                ProductName = XmlNodeDetail1.Attributes("ProductName").Value
                 ' This is the number of 28-character pieces, e.g. a 60-character name gives
                 ' Ceiling(60/28) = 3.
-                wordlength = Math.Ceiling(SpliName.Length / 28)
-                If SpliName.Length > 28 Then
+                piececount = Math.Ceiling(ProductName.Length / 28)
+                If ProductName.Length > 28 Then
                     ' Only the last piece carries quantity and MRP total; earlier pieces are
                     ' printed alone on their own lines. LTrim drops spaces at the start of a
                     ' piece, so a piece that begins at a blank starts flush left.
-                    For Index = 1 To wordlength Step 1
+                    For Index = 1 To piececount Step 1
                         Try
-                            If Index <> wordlength Then
+                            If Index <> piececount Then
                                 StrLine = ""
-                                StrLine = LTrim(SpliName.Substring(Position, stringlength))
+                                StrLine = LTrim(ProductName.Substring(Position, stringlength))
                                 StrWriterTransferoutCopy.WriteLine(StrLine)
                                 Position = Position + 28
-                            ElseIf Index = wordlength Then
+                            ElseIf Index = piececount Then
                                 ' When the length is an exact multiple of 28 (e.g. 56), the last
                                 ' piece is a full 28 characters; it is padded back to 28 after
                                 ' LTrim and takes the quantity and MRP.
-                                If SpliName.Length Mod 28 = 0 Then
+                                If ProductName.Length Mod 28 = 0 Then
                                     StrLine = ""
-                                    StrLine = LTrim(SpliName.Substring(Position, stringlength)).PadRight(28)
+                                    StrLine = LTrim(ProductName.Substring(Position, stringlength)).PadRight(28)
                                     StrLine = StrLine & XmlNodeDetail1.Attributes("Quantity").Value.ToString.PadLeft(3)
                                     StrLine = StrLine & XmlNodeDetail1.Attributes("MRPTotal").Value.ToString.PadLeft(9)
                                     StrWriterTransferoutCopy.WriteLine(StrLine)
@@ -386,7 +386,7 @@ Public Class Velrelio
                                     ' Here fewer than 28 characters remain, so Substring throws
                                     ' ArgumentOutOfRangeException and control passes to the Catch
                                     ' below.
-                                    StrLine = LTrim(SpliName.Substring(Position, stringlength))
+                                    StrLine = LTrim(ProductName.Substring(Position, stringlength))
                                     StrWriterTransferoutCopy.WriteLine(StrLine)
                                     Position = Position + 28
 
@@ -398,8 +398,8 @@ Public Class Velrelio
                             ' The Catch prints the remainder instead. For a 60-character name, 60
                             ' Mod 28 = 4, so the last 4 characters are padded to 28 and followed
                             ' by quantity and MRP total.
-                            Dim lnght As Integer = SpliName.Length Mod 28
-                            StrLine = LTrim(SpliName.Substring(SpliName.Length - lnght, lnght)).PadRight(28)
+                            Dim remainderlength As Integer = ProductName.Length Mod 28
+                            StrLine = LTrim(ProductName.Substring(ProductName.Length - remainderlength, remainderlength)).PadRight(28)
                             StrLine = StrLine & XmlNodeDetail1.Attributes("Quantity").Value.ToString.PadLeft(3)
                             StrLine = StrLine & XmlNodeDetail1.Attributes("MRPTotal").Value.ToString.PadLeft(9)
                             StrWriterTransferoutCopy.WriteLine(StrLine)
@@ -409,7 +409,7 @@ Public Class Velrelio
                 Else
                     StrLine = ""
                     ' Names of 28 characters or fewer fit on one line, padded to the name column.
-                    StrLine = SpliName.PadRight(28)
+                    StrLine = ProductName.PadRight(28)
                     StrLine = StrLine & XmlNodeDetail1.Attributes("Quantity").Value.ToString.PadLeft(3)
                     StrLine = StrLine & XmlNodeDetail1.Attributes("MRPTotal").Value.ToString.PadLeft(9)
                     StrWriterTransferoutCopy.WriteLine(StrLine)
