@@ -377,8 +377,8 @@ Public Class Velrelio
                                 If ProductName.Length Mod 28 = 0 Then
                                     StrLine = ""
                                     StrLine = LTrim(ProductName.Substring(Position, stringlength)).PadRight(28)
-                                    StrLine = StrLine & XmlNodeDetail1.Attributes("Quantity").Value.ToString.PadLeft(3)
-                                    StrLine = StrLine & XmlNodeDetail1.Attributes("MRPTotal").Value.ToString.PadLeft(9)
+                                    StrLine = StrLine & XmlNodeDetail1.Attributes("Quantity").Value.PadLeft(3)
+                                    StrLine = StrLine & XmlNodeDetail1.Attributes("MRPTotal").Value.PadLeft(9)
                                     StrWriterTransferoutCopy.WriteLine(StrLine)
                                     Position = Position + 28
                                 Else
@@ -400,8 +400,8 @@ Public Class Velrelio
                             ' by quantity and MRP total.
                             Dim remainderlength As Integer = ProductName.Length Mod 28
                             StrLine = LTrim(ProductName.Substring(ProductName.Length - remainderlength, remainderlength)).PadRight(28)
-                            StrLine = StrLine & XmlNodeDetail1.Attributes("Quantity").Value.ToString.PadLeft(3)
-                            StrLine = StrLine & XmlNodeDetail1.Attributes("MRPTotal").Value.ToString.PadLeft(9)
+                            StrLine = StrLine & XmlNodeDetail1.Attributes("Quantity").Value.PadLeft(3)
+                            StrLine = StrLine & XmlNodeDetail1.Attributes("MRPTotal").Value.PadLeft(9)
                             StrWriterTransferoutCopy.WriteLine(StrLine)
 
                         End Try
@@ -410,8 +410,8 @@ Public Class Velrelio
                     StrLine = ""
                     ' Names of 28 characters or fewer fit on one line, padded to the name column.
                     StrLine = ProductName.PadRight(28)
-                    StrLine = StrLine & XmlNodeDetail1.Attributes("Quantity").Value.ToString.PadLeft(3)
-                    StrLine = StrLine & XmlNodeDetail1.Attributes("MRPTotal").Value.ToString.PadLeft(9)
+                    StrLine = StrLine & XmlNodeDetail1.Attributes("Quantity").Value.PadLeft(3)
+                    StrLine = StrLine & XmlNodeDetail1.Attributes("MRPTotal").Value.PadLeft(9)
                     StrWriterTransferoutCopy.WriteLine(StrLine)
                 End If
             Next
@@ -421,8 +421,8 @@ Public Class Velrelio
             ' detail lines printed above.
             StrLine = ""
             StrLine = "Total".PadRight(28)
-            StrLine = StrLine & XmlNodeTransferOutHeader.Attributes("NetQuantity").Value.ToString.PadLeft(3)
-            StrLine = StrLine & XmlNodeTransferOutHeader.Attributes("MRPValue").Value.ToString.PadLeft(9)
+            StrLine = StrLine & XmlNodeTransferOutHeader.Attributes("NetQuantity").Value.PadLeft(3)
+            StrLine = StrLine & XmlNodeTransferOutHeader.Attributes("MRPValue").Value.PadLeft(9)
             StrWriterTransferoutCopy.WriteLine(StrLine)
             StrWriterTransferoutCopy.WriteLine("")
 
@@ -493,6 +493,6 @@ Public Class Velrelio
             End If
         End Try
 
-        Return CreatePrint.ToString
+        Return CreatePrint
     End Function
 End Class
