@@ -340,7 +340,7 @@ Public Class Velrelio
             CallingFunction = "10"
             StrLine = ""
 
-            ' Column widths 28 + 3 + 9 = 40 must match the PadRight(28), PadLeft(3) and PadLeft(9)
+            ' Column widths 28 + 3 + 9 = 40 must match the PadRight(stringlength), PadLeft(3) and PadLeft(9)
             ' used for every detail and total line below. Values wider than 3 or 9 are not cut and
             ' shift the line right.
             StrLine += "ProductName".PadRight(28)
@@ -358,8 +358,8 @@ Public Class Velrelio
                 ProductName = XmlNodeDetail1.Attributes("ProductName").Value
                 ' This is the number of 28-character pieces, e.g. a 60-character name gives
                 ' Ceiling(60/28) = 3.
-                piececount = Math.Ceiling(ProductName.Length / 28)
-                If ProductName.Length > 28 Then
+                piececount = Math.Ceiling(ProductName.Length / stringlength)
+                If ProductName.Length > stringlength Then
                     ' Only the last piece carries quantity and MRP total; earlier pieces are
                     ' printed alone on their own lines. LTrim drops spaces at the start of a
                     ' piece, so a piece that begins at a blank starts flush left.
@@ -369,18 +369,18 @@ Public Class Velrelio
                                 StrLine = ""
                                 StrLine = LTrim(ProductName.Substring(Position, stringlength))
                                 StrWriterTransferoutCopy.WriteLine(StrLine)
-                                Position = Position + 28
+                                Position = Position + stringlength
                             ElseIf Index = piececount Then
                                 ' When the length is an exact multiple of 28 (e.g. 56), the last
                                 ' piece is a full 28 characters; it is padded back to 28 after
                                 ' LTrim and takes the quantity and MRP.
-                                If ProductName.Length Mod 28 = 0 Then
+                                If ProductName.Length Mod stringlength = 0 Then
                                     StrLine = ""
-                                    StrLine = LTrim(ProductName.Substring(Position, stringlength)).PadRight(28)
+                                    StrLine = LTrim(ProductName.Substring(Position, stringlength)).PadRight(stringlength)
                                     StrLine = StrLine & XmlNodeDetail1.Attributes("Quantity").Value.PadLeft(3)
                                     StrLine = StrLine & XmlNodeDetail1.Attributes("MRPTotal").Value.PadLeft(9)
                                     StrWriterTransferoutCopy.WriteLine(StrLine)
-                                    Position = Position + 28
+                                    Position = Position + stringlength
                                 Else
                                     StrLine = ""
                                     ' Here fewer than 28 characters remain, so Substring throws
@@ -388,7 +388,7 @@ Public Class Velrelio
                                     ' below.
                                     StrLine = LTrim(ProductName.Substring(Position, stringlength))
                                     StrWriterTransferoutCopy.WriteLine(StrLine)
-                                    Position = Position + 28
+                                    Position = Position + stringlength
 
                                 End If
                             End If
@@ -398,8 +398,8 @@ Public Class Velrelio
                             ' The Catch prints the remainder instead. For a 60-character name, 60
                             ' Mod 28 = 4, so the last 4 characters are padded to 28 and followed
                             ' by quantity and MRP total.
-                            Dim remainderlength As Integer = ProductName.Length Mod 28
-                            StrLine = LTrim(ProductName.Substring(ProductName.Length - remainderlength, remainderlength)).PadRight(28)
+                            Dim remainderlength As Integer = ProductName.Length Mod stringlength
+                            StrLine = LTrim(ProductName.Substring(ProductName.Length - remainderlength, remainderlength)).PadRight(stringlength)
                             StrLine = StrLine & XmlNodeDetail1.Attributes("Quantity").Value.PadLeft(3)
                             StrLine = StrLine & XmlNodeDetail1.Attributes("MRPTotal").Value.PadLeft(9)
                             StrWriterTransferoutCopy.WriteLine(StrLine)
@@ -409,7 +409,7 @@ Public Class Velrelio
                 Else
                     StrLine = ""
                     ' Names of 28 characters or fewer fit on one line, padded to the name column.
-                    StrLine = ProductName.PadRight(28)
+                    StrLine = ProductName.PadRight(stringlength)
                     StrLine = StrLine & XmlNodeDetail1.Attributes("Quantity").Value.PadLeft(3)
                     StrLine = StrLine & XmlNodeDetail1.Attributes("MRPTotal").Value.PadLeft(9)
                     StrWriterTransferoutCopy.WriteLine(StrLine)
@@ -420,7 +420,7 @@ Public Class Velrelio
             ' Totals come from the header's NetQuantity and MRPValue, not from adding up the
             ' detail lines printed above.
             StrLine = ""
-            StrLine = "Total".PadRight(28)
+            StrLine = "Total".PadRight(stringlength)
             StrLine = StrLine & XmlNodeTransferOutHeader.Attributes("NetQuantity").Value.PadLeft(3)
             StrLine = StrLine & XmlNodeTransferOutHeader.Attributes("MRPValue").Value.PadLeft(9)
             StrWriterTransferoutCopy.WriteLine(StrLine)
